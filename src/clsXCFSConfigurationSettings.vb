@@ -10,8 +10,8 @@ Public Class clsXCFSConfigurationSettings
         MyBase.New()
 
         ' The file sits next to the assembly that called this constructor, e.g. App.exe gives
-        ' App.exe.settings.xml.
-        Filename = Reflection.Assembly.GetCallingAssembly.GetName().CodeBase + ".settings.xml"
+        ' App.exe.settings.xml, named by the assembly's file path.
+        Filename = Reflection.Assembly.GetCallingAssembly.Location + ".settings.xml"
         ' 10 is only the initial capacity; the table grows as keys are added.
         settings = New Hashtable(10)
 

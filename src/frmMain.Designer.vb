@@ -153,6 +153,7 @@ Partial Class frmMain
         Me.lblProg.Location = New System.Drawing.Point(8, 8)
         Me.lblProg.Size = New System.Drawing.Size(216, 16)
         Me.lblProg.Text = "lblProg"
+        Me.ClientSize = Me.TabControl1.Size
         Me.Controls.Add(Me.TabControl1)
         Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
         Me.Menu = Me.MainMenu1

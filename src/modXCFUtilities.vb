@@ -48,10 +48,10 @@ Module modXCFUtilities
         Dim l_strVorerst As String
 
         ' The first module of the executing assembly is the file the code runs from. Its
-        ' folder is returned with a trailing backslash.
+        ' folder is returned with a trailing directory separator.
         l_strApp = System.Reflection.Assembly.GetExecutingAssembly.GetModules()(0).FullyQualifiedName
         l_strVorerst = System.IO.Path.GetDirectoryName(l_strApp)
-        If Right(l_strVorerst, 1) <> "\" Then l_strVorerst = l_strVorerst & "\"
+        If Right(l_strVorerst, 1) <> IO.Path.DirectorySeparatorChar Then l_strVorerst = l_strVorerst & IO.Path.DirectorySeparatorChar
 
         GetAppPath = l_strVorerst
     End Function
@@ -192,7 +192,7 @@ Module modXCFUtilities
         ' rolls 29 February into 1 March in a non-leap year, so such a birthday matches 1
         ' March then. DateSerial yields midnight, so p_dtmDatum must carry no time of day to
         ' match.
-        l_dtmBoden = DateSerial(Year(p_dtmDatum), Month(p_dtmGeburtsdatum), Day(p_dtmGeburtsdatum))
+        l_dtmBoden = DateSerial(Year(p_dtmDatum), Month(p_dtmGeburtsdatum), DateAndTime.Day(p_dtmGeburtsdatum))
         If l_dtmBoden = p_dtmDatum Then
             HasBirthday = True
         Else

@@ -103,7 +103,7 @@ Module mod_Status_HTML
 
                     ' Position
                     str_Img = str_Img & "Lat: " & mod_MapMath.Format_LatLon(.FSH_Players(idx_Player).Latitude, "NS", 2) & _
-                        ", Lon: " & mod_MapMath.Format_LatLon(.FSH_Players(idx_Player).Longitude, "WE", 2)
+                        ", Lon: " & mod_MapMath.Format_LatLon(.FSH_Players(idx_Player).Longitude, "EW", 2)
                     str_Img = str_Img & vbNewLine
 
                 Next
@@ -125,8 +125,8 @@ Module mod_Status_HTML
 
         ' Statuszeile aktualisieren
         p_lblStatus.Text = ""
-        ' "hh" is the 12-hour clock without AM/PM, so 14:05:09 shows as 02:05:09.
-        p_lblStatus.Text = "Status " & Format(Now, "hh:mm:ss")
+        ' "HH" is the 24-hour clock, so 14:05:09 shows as 14:05:09.
+        p_lblStatus.Text = "Status " & Format(Now, "HH:mm:ss")
 
         l_blnRunning = False
     End Sub

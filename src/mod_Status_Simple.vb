@@ -33,11 +33,11 @@ Module mod_Status_Simple
     Dim Map_Backgrounds() As Map_Background
 
     ' Farben
-    Dim color_Background As System.Drawing.Color = Color.FromArgb(15198183)
-    Dim color_Aircraft_Mark As System.Drawing.Color = Color.FromArgb(16724016)
-    Dim color_Aircraft_Label As System.Drawing.Color = Color.FromArgb(16724016)
-    Dim color_Grid_Line As System.Drawing.Color = Color.FromArgb(16777215)
-    Dim color_Grid_Label As System.Drawing.Color = Color.FromArgb(4210752)
+    Dim color_Background As System.Drawing.Color = Color.FromArgb(255, Color.FromArgb(15198183))
+    Dim color_Aircraft_Mark As System.Drawing.Color = Color.FromArgb(255, Color.FromArgb(16724016))
+    Dim color_Aircraft_Label As System.Drawing.Color = Color.FromArgb(255, Color.FromArgb(16724016))
+    Dim color_Grid_Line As System.Drawing.Color = Color.FromArgb(255, Color.FromArgb(16777215))
+    Dim color_Grid_Label As System.Drawing.Color = Color.FromArgb(255, Color.FromArgb(4210752))
 
     ' Schrift
     Dim size_Aircraft_Label As Integer = 8
@@ -281,7 +281,7 @@ Module mod_Status_Simple
                         ' Spieler vorhanden
                         ' Quadrat zeichnen
                         p_Graph.DrawRectangle(pen_Aircraft_Mark, _
-                            x_trans - size_Aircraft_Mark / 2, y_trans - size_Aircraft_Mark / 2, _
+                            CInt(x_trans - size_Aircraft_Mark / 2), CInt(y_trans - size_Aircraft_Mark / 2), _
                             size_Aircraft_Mark, size_Aircraft_Mark)
 
                         strText = .FSH_Players(i).PlayerName & vbNewLine & _
@@ -317,10 +317,10 @@ Module mod_Status_Simple
                             l_kurs_r = l_kurs_x - (8 * Math.Sin((.FSH_Players(i).Heading + 15) * 3.14159 / 180))
                             l_kurs_b = l_kurs_y + (8 * Math.Cos((.FSH_Players(i).Heading + 15) * 3.14159 / 180))
 
-                            p_Graph.DrawLine(pen_Aircraft_Mark, x_trans, y_trans, l_kurs_x, l_kurs_y)
-                            p_Graph.DrawLine(pen_Aircraft_Mark, l_kurs_l, l_kurs_t, l_kurs_x, l_kurs_y)
-                            p_Graph.DrawLine(pen_Aircraft_Mark, l_kurs_r, l_kurs_b, l_kurs_x, l_kurs_y)
-                            p_Graph.DrawLine(pen_Aircraft_Mark, l_kurs_r, l_kurs_b, l_kurs_l, l_kurs_t)
+                            p_Graph.DrawLine(pen_Aircraft_Mark, CInt(x_trans), CInt(y_trans), CInt(l_kurs_x), CInt(l_kurs_y))
+                            p_Graph.DrawLine(pen_Aircraft_Mark, CInt(l_kurs_l), CInt(l_kurs_t), CInt(l_kurs_x), CInt(l_kurs_y))
+                            p_Graph.DrawLine(pen_Aircraft_Mark, CInt(l_kurs_r), CInt(l_kurs_b), CInt(l_kurs_x), CInt(l_kurs_y))
+                            p_Graph.DrawLine(pen_Aircraft_Mark, CInt(l_kurs_r), CInt(l_kurs_b), CInt(l_kurs_l), CInt(l_kurs_t))
                         End If
                     End If
                 End If
@@ -368,10 +368,10 @@ Module mod_Status_Simple
 
         Do Until l_dblLon > l_dblLonEnd
             ' Only X is used here. The line is drawn over the full bitmap height.
-            Trans_Transform((l_dblLatStart + l_dblLatEnd) / 2, l_dblLon, l_dblPosX, l_dblPosY, True)
+            Trans_Transform((l_dblLatStart + l_dblLatEnd) / 2, l_dblLon, l_dblPosX, l_dblPosY, False)
 
             If l_dblPosX > 0 Then
-                p_Graph.DrawLine(pen_Grid_Line, l_dblPosX, 0, l_dblPosX, px_Size_Height)
+                p_Graph.DrawLine(pen_Grid_Line, CInt(l_dblPosX), 0, CInt(l_dblPosX), px_Size_Height)
             End If
 
             l_dblLon = l_dblLon + l_dblLatStep
@@ -380,10 +380,10 @@ Module mod_Status_Simple
         l_dblLat = l_dblLatStart
 
         Do Until l_dblLat > l_dblLatEnd
-            Trans_Transform(l_dblLat, (l_dblLonStart + l_dblLonEnd) / 2, l_dblPosX, l_dblPosY, True)
+            Trans_Transform(l_dblLat, (l_dblLonStart + l_dblLonEnd) / 2, l_dblPosX, l_dblPosY, False)
 
             If l_dblPosY > 0 Then
-                p_Graph.DrawLine(pen_Grid_Line, 0, l_dblPosY, px_Size_Width, l_dblPosY)
+                p_Graph.DrawLine(pen_Grid_Line, 0, CInt(l_dblPosY), px_Size_Width, CInt(l_dblPosY))
             End If
 
             l_dblLat = l_dblLat + l_dblLatStep
@@ -395,7 +395,7 @@ Module mod_Status_Simple
         l_dblLon = l_dblLonStart
 
         Do Until l_dblLon > l_dblLonEnd
-            Trans_Transform((l_dblLatStart + l_dblLatEnd) / 2, l_dblLon, l_dblPosX, l_dblPosY, True)
+            Trans_Transform((l_dblLatStart + l_dblLatEnd) / 2, l_dblLon, l_dblPosX, l_dblPosY, False)
 
             If l_dblPosX > 0 Then
                 l_strText = mod_MapMath.Format_LatLon(l_dblLon, "EW", 0)
@@ -414,7 +414,7 @@ Module mod_Status_Simple
         l_dblLat = l_dblLatStart
 
         Do Until l_dblLat > l_dblLatEnd
-            Trans_Transform(l_dblLat, (l_dblLonStart + l_dblLonEnd) / 2, l_dblPosX, l_dblPosY, True)
+            Trans_Transform(l_dblLat, (l_dblLonStart + l_dblLonEnd) / 2, l_dblPosX, l_dblPosY, False)
 
             If l_dblPosY > 0 Then
                 l_strText = mod_MapMath.Format_LatLon(l_dblLat, "NS", 0)
