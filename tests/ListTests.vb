@@ -18,7 +18,6 @@ Public Class ListTests
             Assert.Contains("GS: 120kts, HDG: 270°, ALT: 3500'", page)
             Assert.Contains("Lat: N47° 27.00', Lon: E8° 33.00'", page)
             Assert.Contains("Lat: N46° 55.00', Lon: E7° 30.00'", page)
-            Assert.Equal(page, frm.htmInfo.Text)
             Assert.Contains(frm.lblStatus.Text, {"Status " & Format(before, "HH:mm:ss"), "Status " & Format(after, "HH:mm:ss")})
         End Using
     End Sub

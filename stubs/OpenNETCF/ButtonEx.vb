@@ -5,10 +5,7 @@ Namespace OpenNETCF.Windows.Forms
     Public Class ButtonEx
         Inherits System.Windows.Forms.Button
 
-        Public Shadows Property ImageAlign() As OpenNETCF.Drawing.ContentAlignment
-            Get
-                Return CType(MyBase.ImageAlign, OpenNETCF.Drawing.ContentAlignment)
-            End Get
+        Public Shadows WriteOnly Property ImageAlign() As OpenNETCF.Drawing.ContentAlignment
             Set(ByVal Value As OpenNETCF.Drawing.ContentAlignment)
                 MyBase.ImageAlign = CType(Value, System.Drawing.ContentAlignment)
             End Set
