@@ -57,6 +57,7 @@ Public Class clsXCFSConfigurationSettings
             Dim msgText As String
             msgText = "Error opening file '" + Filename + " for reading: " + e.ToString
             MsgBox(msgText, MsgBoxStyle.Critical)
+            fs.Close()
             Exit Sub
         End Try
         fs.Close()
@@ -89,7 +90,8 @@ Public Class clsXCFSConfigurationSettings
         Try
             XMLDoc.Load(New XmlTextReader(fs))
         Catch e As Exception
-            ' ignore errors here
+            ' An unreadable file is replaced by the template, so the settings in memory are saved.
+            XMLDoc.LoadXml("<?xml version=""1.0"" encoding=""utf-8""?><configuration><settings /></configuration>")
         End Try
         fs.Close()
 
@@ -141,7 +143,7 @@ Public Class clsXCFSConfigurationSettings
         Catch e As Exception
             Dim msgText As String
             msgText = "Error writing to file '" + Filename + "': " + e.ToString
-            ' no errormsg here
+            MsgBox(msgText, MsgBoxStyle.Critical)
         End Try
     End Sub
 

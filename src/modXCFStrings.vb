@@ -352,8 +352,12 @@ Module modXCFStrings
         intAfter = Len(strZahl)
         If intAfter > 0 Then
             ' The fraction is the digits after the sign divided by ten to their count, e.g. "3.25"
-            ' gives 3 + 25 / 100 = 3.25.
-            dblWert = dblWert + CDbl(strZahl) / 10 ^ intAfter
+            ' gives 3 + 25 / 100 = 3.25. It takes the number's sign, so "-1.5" gives -1 - 0.5.
+            If Left(Trim(p_str), 1) = "-" Then
+                dblWert = dblWert - CDbl(strZahl) / 10 ^ intAfter
+            Else
+                dblWert = dblWert + CDbl(strZahl) / 10 ^ intAfter
+            End If
         End If
         strGetReal = dblWert
         Err.Clear()
@@ -417,6 +421,9 @@ Module modXCFStrings
             nEnd = InStr(nStart, strText, "</" & p_strTag & ">", 1)
             If Not nEnd = 0 Then
                 strText = Left(strText, nStart - 1) & p_strInhalt & Mid(strText, nEnd + Len(p_strTag) + 3)
+            Else
+                ' No closing tag follows, so none follows any later opening tag either.
+                Exit Do
             End If
             nStart = InStr(1, strText, "<" & p_strTag & ">", 1)
         Loop

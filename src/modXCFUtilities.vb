@@ -208,7 +208,7 @@ Module modXCFUtilities
         On Error Resume Next
         Dim l_intUmgleitung As Integer
 
-        l_intUmgleitung = CInt(2.0 ^ p_intBitNr)
+        l_intUmgleitung = 1 << p_intBitNr
         GetBit = p_lng And l_intUmgleitung
         ' Any set bit maps to 1, so the result is 0 or 1 whatever the bit position.
         If GetBit Then GetBit = 1 Else GetBit = 0
@@ -225,7 +225,7 @@ Module modXCFUtilities
         On Error Resume Next
         Dim l_intUmgleitung As Integer
 
-        l_intUmgleitung = CInt(2.0 ^ p_intBitNr)
+        l_intUmgleitung = 1 << p_intBitNr
         ' Clearing subtracts the mask only when the bit is set, so clearing an already clear
         ' bit leaves the value as it is. Any p_intValue other than 0 sets the bit.
         If p_intValue = 0 Then
@@ -349,17 +349,18 @@ Module modXCFUtilities
         Dim l_lngF As Integer
 
         Err.Clear()
-        ' An unallocated target makes UBound fail, and its upper bound is then taken as 0.
+        ' An unallocated target makes UBound fail, and its upper bound is then taken as -1, as
+        ' for an empty array. The source goes into the slots after the target's last byte.
         l_lngF = UBound(p_bytZiel)
         If Err.Number <> 0 Then
-            l_lngF = 0
+            l_lngF = -1
             Err.Clear()
         End If
 
         l_lngAnz = UBound(p_bytQuelle)
         ReDim Preserve p_bytZiel(l_lngF + l_lngAnz + 1)
         For i = 0 To UBound(p_bytQuelle)
-            p_bytZiel(i + l_lngF) = p_bytQuelle(i)
+            p_bytZiel(i + l_lngF + 1) = p_bytQuelle(i)
         Next i
     End Sub
     Public Sub FocusFull(ByRef p_ctl As TextBox)

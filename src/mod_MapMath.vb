@@ -25,7 +25,8 @@ Module mod_MapMath
             ' needed below to pick the east or west half.
             dblAW = System.Math.Atan(dblDeltaLat / dblDeltaLon) * (180 / PI)
         Else
-            dblAW = 0
+            ' Due north or south: the limit of Atan, 90 or -90 by the sign of the latitude difference.
+            dblAW = 90 * Math.Sign(dblDeltaLat)
         End If
 
         If dblAW < -90 Then
@@ -73,10 +74,10 @@ Module mod_MapMath
         ' Spherical law of cosines; this is the cosine of the arc between the two points.
         dist = System.Math.Sin(deg2rad(p_dblLat1)) * System.Math.Sin(deg2rad(p_dblLat2)) + System.Math.Cos(deg2rad(p_dblLat1)) * System.Math.Cos(deg2rad(p_dblLat2)) * System.Math.Cos(deg2rad(dblLonDif))
         dist = acos(dist)
-        ' The arc is turned back into degrees so that 60 per degree applies. Example: 1 degree of
-        ' arc gives 60 * 1.1515 = 69.09.
+        ' The arc is turned back into degrees so that 60 nm per degree applies. Example: 1 degree
+        ' of arc gives 60.
         dist = rad2deg(dist)
-        dblResult = dist * 60 * 1.1515
+        dblResult = dist * 60
 
         Return dblResult
 

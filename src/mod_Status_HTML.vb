@@ -20,6 +20,7 @@ Module mod_Status_HTML
         If l_blnRunning Then
             Exit Sub
         End If
+        ' The Finally below resets the flag on every way out, an error included.
         l_blnRunning = True
 
         Dim l_fsh_Scenery As FSHost_XML
@@ -27,108 +28,112 @@ Module mod_Status_HTML
         Dim idx_Player As Integer
         Dim str_Img As String
 
-        ' im Label anzeigen
-        p_lblStatus.Text = "Accessing Server..."
-        p_lblStatus.Refresh()
+        Try
+            ' im Label anzeigen
+            p_lblStatus.Text = "Accessing Server..."
+            p_lblStatus.Refresh()
 
 
-        ' FSHost-Objekt aktualisieren
-        l_fsh_Scenery = FSHOST_GetObj()
+            ' FSHost-Objekt aktualisieren
+            l_fsh_Scenery = FSHOST_GetObj()
 
-        ' Probe
-        If l_fsh_Scenery.ErrorText <> "" Then
-            ' Fehlermeldung holen
-            p_lblStatus.Text = "Error!"
+            ' Probe
+            If l_fsh_Scenery.ErrorText <> "" Then
+                ' Fehlermeldung holen
+                p_lblStatus.Text = "Error!"
 
-            ' HTML in Browser anzeigen
-            ' falls kein Automat
-            If Not p_blnAutomat Then
-                ' The error text is encoded like all server text, so markup in it cannot change
-                ' the page.
-                str_Img = "<html><body><small>" + Html_Encode(l_fsh_Scenery.ErrorText) + "</small></body></html"
+                ' HTML in Browser anzeigen
+                ' falls kein Automat
+                If Not p_blnAutomat Then
+                    ' The error text is encoded like all server text, so markup in it cannot change
+                    ' the page.
+                    str_Img = "<html><body><small>" + Html_Encode(l_fsh_Scenery.ErrorText) + "</small></body></html"
 
+                    p_htmStatus.Clear()
+                    p_htmStatus.Source = str_Img
+                End If
+
+                l_blnRunning = False
+                Exit Sub
+            End If
+
+
+            ' XML-Daten aufbereiten
+            l_fsh_Scenery.XML_Parse()
+
+
+            ' einen Eintrag je Spieler !!
+            str_Img = "<b>Server: " & Html_Encode(l_fsh_Scenery.FSH_ServerName) & "</b><br>"
+
+            str_Img = str_Img & "Pilots: " & CStr(l_fsh_Scenery.FSH_CurrentPilots) & "/" & Html_Encode(CStr(l_fsh_Scenery.FSH_MaxPilots))
+            If l_fsh_Scenery.FSH_CurrentObservers > 0 Then
+                str_Img = str_Img & ", Observer: " & CStr(l_fsh_Scenery.FSH_CurrentObservers) & "/" & Html_Encode(CStr(l_fsh_Scenery.FSH_MaxObservers))
+            End If
+            str_Img = str_Img & "<br>"
+
+            If l_fsh_Scenery.FSH_Weather <> "" Then
+                str_Img = str_Img & "Weather: " & Html_Encode(l_fsh_Scenery.FSH_Weather) & vbNewLine
+            End If
+
+            ' Blockumbruch
+            If (l_fsh_Scenery.FSH_CurrentObservers + _
+                l_fsh_Scenery.FSH_CurrentPilots) > 0 Then
+                str_Img = str_Img & " " & vbNewLine
+
+                With l_fsh_Scenery
+                    For idx_Player = 0 To UBound(.FSH_Players)
+
+                        ' Kopfzeile
+                        str_Img = str_Img & "<b>" & Html_Encode(.FSH_Players(idx_Player).PlayerName) & "</b>: " & _
+                            Html_Encode(.FSH_Players(idx_Player).NearAirport)
+
+                        ' falls vorhanden: Distanz
+                        If .FSH_Players(idx_Player).NearDistance <> "" Then
+                            str_Img = str_Img & " (" & Html_Encode(.FSH_Players(idx_Player).NearDistance) & ")"
+                        End If
+                        str_Img = str_Img & vbNewLine
+
+                        ' Flugzeug
+                        str_Img = str_Img & Html_Encode(.FSH_Players(idx_Player).Aircraft)
+                        str_Img = str_Img & vbNewLine
+
+                        ' Geschwindigkeit 
+                        str_Img = str_Img & "GS: " & .FSH_Players(idx_Player).Speed & "kts, " & _
+                            "HDG: " & .FSH_Players(idx_Player).Heading & "°, " & _
+                            "ALT: " & .FSH_Players(idx_Player).Altitude & "'"
+                        str_Img = str_Img & vbNewLine
+
+                        ' Position
+                        str_Img = str_Img & "Lat: " & mod_MapMath.Format_LatLon(.FSH_Players(idx_Player).Latitude, "NS", 2) & _
+                            ", Lon: " & mod_MapMath.Format_LatLon(.FSH_Players(idx_Player).Longitude, "EW", 2)
+                        str_Img = str_Img & vbNewLine
+
+                    Next
+                End With
+            End If
+
+            str_Img = Replace(str_Img, vbNewLine, "<br>")
+
+            ' Label aktualisieren
+            str_Img = "<html><body><small>" + str_Img + "</small></body></html"
+
+            ' Anzeige aktualisieren
+            ' HTMLTextbox aktualisieren
+            If str_Img <> p_htmStatus.Source Then
+                ' nur, wenn sich der Text geändert hat!
                 p_htmStatus.Clear()
                 p_htmStatus.Source = str_Img
             End If
 
+            ' Statuszeile aktualisieren
+            p_lblStatus.Text = ""
+            ' "HH" is the 24-hour clock, so 14:05:09 shows as 14:05:09.
+            p_lblStatus.Text = "Status " & Format(Now, "HH:mm:ss")
+
             l_blnRunning = False
-            Exit Sub
-        End If
-
-
-        ' XML-Daten aufbereiten
-        l_fsh_Scenery.XML_Parse()
-
-
-        ' einen Eintrag je Spieler !!
-        str_Img = "<b>Server: " & Html_Encode(l_fsh_Scenery.FSH_ServerName) & "</b><br>"
-
-        str_Img = str_Img & "Pilots: " & CStr(l_fsh_Scenery.FSH_CurrentPilots) & "/" & Html_Encode(CStr(l_fsh_Scenery.FSH_MaxPilots))
-        If l_fsh_Scenery.FSH_CurrentObservers > 0 Then
-            str_Img = str_Img & ", Observer: " & CStr(l_fsh_Scenery.FSH_CurrentObservers) & "/" & Html_Encode(CStr(l_fsh_Scenery.FSH_MaxObservers))
-        End If
-        str_Img = str_Img & "<br>"
-
-        If l_fsh_Scenery.FSH_Weather <> "" Then
-            str_Img = str_Img & "Weather: " & Html_Encode(l_fsh_Scenery.FSH_Weather) & vbNewLine
-        End If
-
-        ' Blockumbruch
-        If (l_fsh_Scenery.FSH_CurrentObservers + _
-            l_fsh_Scenery.FSH_CurrentPilots) > 0 Then
-            str_Img = str_Img & " " & vbNewLine
-
-            With l_fsh_Scenery
-                For idx_Player = 0 To UBound(.FSH_Players)
-
-                    ' Kopfzeile
-                    str_Img = str_Img & "<b>" & Html_Encode(.FSH_Players(idx_Player).PlayerName) & "</b>: " & _
-                        Html_Encode(.FSH_Players(idx_Player).NearAirport)
-
-                    ' falls vorhanden: Distanz
-                    If .FSH_Players(idx_Player).NearDistance <> "" Then
-                        str_Img = str_Img & " (" & Html_Encode(.FSH_Players(idx_Player).NearDistance) & ")"
-                    End If
-                    str_Img = str_Img & vbNewLine
-
-                    ' Flugzeug
-                    str_Img = str_Img & Html_Encode(.FSH_Players(idx_Player).Aircraft)
-                    str_Img = str_Img & vbNewLine
-
-                    ' Geschwindigkeit 
-                    str_Img = str_Img & "GS: " & .FSH_Players(idx_Player).Speed & "kts, " & _
-                        "HDG: " & .FSH_Players(idx_Player).Heading & "°, " & _
-                        "ALT: " & .FSH_Players(idx_Player).Altitude & "'"
-                    str_Img = str_Img & vbNewLine
-
-                    ' Position
-                    str_Img = str_Img & "Lat: " & mod_MapMath.Format_LatLon(.FSH_Players(idx_Player).Latitude, "NS", 2) & _
-                        ", Lon: " & mod_MapMath.Format_LatLon(.FSH_Players(idx_Player).Longitude, "EW", 2)
-                    str_Img = str_Img & vbNewLine
-
-                Next
-            End With
-        End If
-
-        str_Img = Replace(str_Img, vbNewLine, "<br>")
-
-        ' Label aktualisieren
-        str_Img = "<html><body><small>" + str_Img + "</small></body></html"
-
-        ' Anzeige aktualisieren
-        ' HTMLTextbox aktualisieren
-        If str_Img <> p_htmStatus.Source Then
-            ' nur, wenn sich der Text geändert hat!
-            p_htmStatus.Clear()
-            p_htmStatus.Source = str_Img
-        End If
-
-        ' Statuszeile aktualisieren
-        p_lblStatus.Text = ""
-        ' "HH" is the 24-hour clock, so 14:05:09 shows as 14:05:09.
-        p_lblStatus.Text = "Status " & Format(Now, "HH:mm:ss")
-
-        l_blnRunning = False
+        Finally
+            l_blnRunning = False
+        End Try
     End Sub
 
     Private Function Html_Encode(ByVal p_strText As String) As String

@@ -166,8 +166,8 @@ Module mod_Status_Simple
         If l_blnRunning Then
             Exit Sub
         End If
-        ' Every Exit Sub below must reset this flag first, otherwise no later timer tick would
-        ' ever draw again.
+        ' The Finally below resets this flag on every way out, an error included, otherwise no
+        ' later timer tick would ever draw again.
         l_blnRunning = True
 
         Dim l_bmpStatus As Bitmap
@@ -179,75 +179,82 @@ Module mod_Status_Simple
 
         Dim l_fsh_Scenery As New FSHost_XML
 
+        Try
 
-        ' FSHost-Objekt aktualisieren
-        l_fsh_Scenery = FSHOST_GetObj()
+            ' FSHost-Objekt aktualisieren
+            l_fsh_Scenery = FSHOST_GetObj()
 
 
-        ' prüfen, ob Lesevorgang erfolgreich war
-        If l_fsh_Scenery.ErrorText <> "" Then
+            ' prüfen, ob Lesevorgang erfolgreich war
+            If l_fsh_Scenery.ErrorText <> "" Then
+                l_blnRunning = False
+                Exit Sub
+            End If
+
+
+            ' XML-Daten aufbereiten
+            l_fsh_Scenery.XML_Parse()
+
+            ' Grafik nur erzeugen, wenn Spieler vorhanden sind!
+            If (l_fsh_Scenery.FSH_CurrentObservers + l_fsh_Scenery.FSH_CurrentPilots) <= 0 Then
+                l_blnRunning = False
+                Exit Sub
+
+            End If
+
+
+            ' Größe der Picturebox ermitteln
+            With p_Bitmap
+                ' The size is read on every call, so the bitmap always matches the current size of the
+                ' PictureBox.
+                px_Size_Width = .Width
+                px_Size_Height = .Height
+            End With
+
+            ' lokale Bitmap erzeugen
+            l_bmpStatus = New Bitmap(px_Size_Width, px_Size_Height)
+            l_gphStatus = Graphics.FromImage(l_bmpStatus)
+
+            ' neue Koordinaten ermitteln
+            Player_Position_Get(l_fsh_Scenery, p_strPlayerName, l_dblLatitude, l_dblLongitude)
+
+            ' Parameter
+            l_dblZoom = p_dblZoom
+            ' This is the same lower limit as the smallest zoom entry.
+            If l_dblZoom < 0.1 Then
+                l_dblZoom = 0.1
+            End If
+
+            ' lokalen Punkt im Mittelpunkt festlegen
+            ' Größe des Darstellungsbereichs auf Bitmapgröße setzen
+            ' sichtbaren Bereich festlegen
+            Trans_Set_CenterPoint(l_dblLatitude, l_dblLongitude)
+            Trans_Set_WindowXY(0, 0, px_Size_Width, px_Size_Height)
+            Trans_Set_Area(l_dblZoom)
+
+            ' Hintergrundfarbe füllen
+            Draw_Background(l_gphStatus, l_bmpStatus)
+
+            ' None of the zoom entries reaches 20, so for them the grid is always drawn.
+            If l_dblZoom < 20 Then
+                Draw_Raster(l_gphStatus, l_bmpStatus)
+            End If
+
+            ' Spieler einzeichnen
+            Draw_Players(l_gphStatus, l_bmpStatus, l_fsh_Scenery)
+            l_gphStatus.Dispose()
+
+            ' Bitmap übernehmen, and release the one shown before
+            Dim l_imgOld As Image = p_Bitmap.Image
+            p_Bitmap.Image = l_bmpStatus
+            If Not l_imgOld Is Nothing Then l_imgOld.Dispose()
+
+            p_Bitmap.Refresh()
+
             l_blnRunning = False
-            Exit Sub
-        End If
-
-
-        ' XML-Daten aufbereiten
-        l_fsh_Scenery.XML_Parse()
-
-        ' Grafik nur erzeugen, wenn Spieler vorhanden sind!
-        If (l_fsh_Scenery.FSH_CurrentObservers + l_fsh_Scenery.FSH_CurrentPilots) <= 0 Then
+        Finally
             l_blnRunning = False
-            Exit Sub
-
-        End If
-
-
-        ' Größe der Picturebox ermitteln
-        With p_Bitmap
-            ' The size is read on every call, so the bitmap always matches the current size of the
-            ' PictureBox.
-            px_Size_Width = .Width
-            px_Size_Height = .Height
-        End With
-
-        ' lokale Bitmap erzeugen
-        l_bmpStatus = New Bitmap(px_Size_Width, px_Size_Height)
-        l_gphStatus = Graphics.FromImage(l_bmpStatus)
-
-        ' neue Koordinaten ermitteln
-        Player_Position_Get(l_fsh_Scenery, p_strPlayerName, l_dblLatitude, l_dblLongitude)
-
-        ' Parameter
-        l_dblZoom = p_dblZoom
-        ' This is the same lower limit as the smallest zoom entry.
-        If l_dblZoom < 0.1 Then
-            l_dblZoom = 0.1
-        End If
-
-        ' lokalen Punkt im Mittelpunkt festlegen
-        ' Größe des Darstellungsbereichs auf Bitmapgröße setzen
-        ' sichtbaren Bereich festlegen
-        Trans_Set_CenterPoint(l_dblLatitude, l_dblLongitude)
-        Trans_Set_WindowXY(0, 0, px_Size_Width, px_Size_Height)
-        Trans_Set_Area(l_dblZoom)
-
-        ' Hintergrundfarbe füllen
-        Draw_Background(l_gphStatus, l_bmpStatus)
-
-        ' None of the zoom entries reaches 20, so for them the grid is always drawn.
-        If l_dblZoom < 20 Then
-            Draw_Raster(l_gphStatus, l_bmpStatus)
-        End If
-
-        ' Spieler einzeichnen
-        Draw_Players(l_gphStatus, l_bmpStatus, l_fsh_Scenery)
-
-        ' Bitmap übernehmen
-        p_Bitmap.Image = l_bmpStatus
-
-        p_Bitmap.Refresh()
-
-        l_blnRunning = False
+        End Try
     End Sub
 
     ''' <summary>

@@ -51,8 +51,9 @@ Module mod_Transform
         p_dblX = m_dblX1 + (p_dblLongitude - m_dblLon1) * m_dblScaleL2Y
         p_dblY = m_dblY1 + (p_dblLatitude - m_dblLat1) * m_dblScaleL2X
         ' Latitude grows northwards while screen Y grows downwards, so Y is mirrored within the
-        ' window.
-        p_dblY = m_dblY2 - p_dblY
+        ' window, between Y1 and Y2.
+        p_dblY = m_dblY1 + m_dblY2 - p_dblY
+        Trans_Transform = True
 
     End Function
 

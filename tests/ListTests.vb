@@ -1,3 +1,5 @@
+Imports System.IO
+
 ''' <summary>Liste and Automatik: the status read from the FSHost stand-in and shown in htmInfo.</summary>
 Public Class ListTests
 
@@ -31,6 +33,23 @@ Public Class ListTests
 
             Assert.Equal("Error!", frm.lblStatus.Text)
             Assert.Contains("XML_Get: Exception reading Server 'http://localhost:" & port & "/xml':", frm.htmInfo.Source)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Refresh_AfterAnErrorInTheData_ListAndMapRefreshAgain()
+        Dim statusFile As String = ServeStatus(StatusXml(1).Replace("<Players></Players>", ""))
+        Using frm As frmMain = ShowMain()
+            Assert.ThrowsAny(Of Exception)(Sub() frm.btnRefresh.PerformClick())
+            frm.TabControl1.SelectedIndex = 1
+            Assert.ThrowsAny(Of Exception)(Sub() frm.btnRefreshSimple.PerformClick())
+
+            File.WriteAllText(statusFile, StatusXml(0, PilotXml("HB-SWA", "N47° 27.00'", "E8° 33.00'")))
+            frm.btnRefreshSimple.PerformClick()
+            Assert.NotNull(frm.pbSimple.Image)
+            frm.TabControl1.SelectedIndex = 0
+            frm.btnRefresh.PerformClick()
+            Assert.Contains("<b>HB-SWA</b>", frm.htmInfo.Source)
         End Using
     End Sub
 

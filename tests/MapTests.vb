@@ -99,7 +99,7 @@ Public Class MapTests
         Trans_Get_Extents(lat1, lon1, lat2, lon2)
         Assert.Equal({46.5, 7.0, 47.5, 9.0}, {lat1, lon1, lat2, lon2})
 
-        Trans_Transform(47.5, 7, x, y)
+        Assert.True(Trans_Transform(47.5, 7, x, y))
         Assert.Equal({0.0, 0.0}, {x, y})
         Trans_Transform(47, 8, x, y)
         Assert.Equal({100.0, 50.0}, {x, y})
@@ -109,10 +109,18 @@ Public Class MapTests
         Assert.True(Trans_InWindow(46.5, 9))
         Assert.False(Trans_InWindow(47.51, 8))
         Assert.False(Trans_InWindow(47, 6.99))
-        Trans_Transform(45, 8, x, y)
+        Assert.False(Trans_Transform(45, 8, x, y))
         Assert.Equal({-1.0, -1.0}, {x, y})
-        Trans_Transform(45, 8, x, y, False)
+        Assert.True(Trans_Transform(45, 8, x, y, False))
         Assert.Equal({100.0, 250.0}, {x, y})
+
+        ' A window below a 20 px strip: north edge at Y1, south edge at Y2.
+        Trans_Set_WindowXY(0, 20, 200, 120)
+        Trans_Set_Area(1)
+        Trans_Transform(47.5, 7, x, y)
+        Assert.Equal({0.0, 20.0}, {x, y})
+        Trans_Transform(46.5, 9, x, y)
+        Assert.Equal({200.0, 120.0}, {x, y})
     End Sub
 
     <Fact>
@@ -125,6 +133,11 @@ Public Class MapTests
         Assert.Equal("E8° 33.00'", Format_LatLon(8.55, "EW", 2))
         Assert.Equal("W8° 15'", Format_LatLon(-8.25, "EW", 0))
         Assert.Equal("S33° 56.5'", Format_LatLon(-33.941667, "NS", 1))
+    End Sub
+
+    <Fact>
+    Public Sub DistanceNM_IsSixtyNmPerDegreeOfArc()
+        Assert.Equal(60.0, DistanceNM(47, 8, 48, 8), 6)
     End Sub
 
 End Class
