@@ -49,7 +49,7 @@ Public Class FSHost_XML
     ''' throws, which ends up in the message box.
     ''' </summary>
     Public Sub XML_Parse()
-        Dim logon As XmlTextReader
+        Dim reader As XmlTextReader
         Try
             ' setup a namespace manager according to the defined everything namespace
             Dim nt As New NameTable
@@ -58,66 +58,66 @@ Public Class FSHost_XML
             Dim context As XmlParserContext = New XmlParserContext(Nothing, nsmgr, Nothing, XmlSpace.None)
 
             ' create a xmlreader for the parse with a namespace manager
-            logon = New XmlTextReader(Me.XML_Text, XmlNodeType.Document, context)
+            reader = New XmlTextReader(Me.XML_Text, XmlNodeType.Document, context)
             ' No external DTDs or entities are fetched while parsing.
-            logon.XmlResolver = Nothing
+            reader.XmlResolver = Nothing
             ' Without skipping whitespace, the Read after a start tag could land on whitespace
             ' instead of the element's text.
-            logon.WhitespaceHandling = WhitespaceHandling.None
+            reader.WhitespaceHandling = WhitespaceHandling.None
 
-            Do While (logon.Read())
+            Do While (reader.Read())
                 ' Name includes any prefix, so only unprefixed element names match these cases.
-                Dim impie As String = logon.Name
-                Select Case (impie)
+                Dim elementName As String = reader.Name
+                Select Case (elementName)
                     Case "ServerName"
-                        If logon.IsStartElement() Then
+                        If reader.IsStartElement() Then
                             ' Moves from the start tag to its text node. An empty element leaves
                             ' Value empty.
-                            logon.Read()
-                            Me.FSH_ServerName = logon.Value
+                            reader.Read()
+                            Me.FSH_ServerName = reader.Value
                         End If
                     Case "ServerRunTime"
-                        If logon.IsStartElement() Then
-                            logon.Read()
-                            Me.FSH_Uptime = logon.Value
+                        If reader.IsStartElement() Then
+                            reader.Read()
+                            Me.FSH_Uptime = reader.Value
                         End If
                     Case "SessionName"
-                        If logon.IsStartElement() Then
-                            logon.Read()
-                            Me.FSH_SessionName = logon.Value
+                        If reader.IsStartElement() Then
+                            reader.Read()
+                            Me.FSH_SessionName = reader.Value
                         End If
                     Case "CurrentPilots"
-                        If logon.IsStartElement() Then
-                            logon.Read()
+                        If reader.IsStartElement() Then
+                            reader.Read()
                             ' Implicit string-to-Integer conversion. Non-numeric or empty text
                             ' throws, which ends the whole parse at the catch below.
-                            Me.FSH_CurrentPilots = logon.Value
+                            Me.FSH_CurrentPilots = reader.Value
                         End If
                     Case "MaxPilots"
-                        If logon.IsStartElement() Then
-                            logon.Read()
-                            Me.FSH_MaxPilots = logon.Value
+                        If reader.IsStartElement() Then
+                            reader.Read()
+                            Me.FSH_MaxPilots = reader.Value
                         End If
                     Case "CurrentObservers"
-                        If logon.IsStartElement() Then
-                            logon.Read()
-                            Me.FSH_CurrentObservers = logon.Value
+                        If reader.IsStartElement() Then
+                            reader.Read()
+                            Me.FSH_CurrentObservers = reader.Value
                         End If
                     Case "MaxObservers"
-                        If logon.IsStartElement() Then
-                            logon.Read()
-                            Me.FSH_MaxObservers = logon.Value
+                        If reader.IsStartElement() Then
+                            reader.Read()
+                            Me.FSH_MaxObservers = reader.Value
                         End If
                     Case "Weather"
-                        If logon.IsStartElement() Then
-                            logon.Read()
-                            Me.FSH_Weather = logon.Value
+                        If reader.IsStartElement() Then
+                            reader.Read()
+                            Me.FSH_Weather = reader.Value
                         End If
                     Case "Players"
-                        If logon.IsStartElement() Then
+                        If reader.IsStartElement() Then
                             ' This call advances the shared reader past the whole player list
                             ' before the loop continues.
-                            XML_Parse_Players(logon)
+                            XML_Parse_Players(reader)
                         End If
                 End Select
             Loop

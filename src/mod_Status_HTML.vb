@@ -23,10 +23,10 @@ Module mod_Status_HTML
         ' The Finally below resets the flag on every way out, an error included.
         l_blnRunning = True
 
-        Dim l_fsh_Scenery As FSHost_XML
+        Dim l_fsh_Status As FSHost_XML
 
         Dim idx_Player As Integer
-        Dim str_Img As String
+        Dim str_Html As String
 
         Try
             ' im Label anzeigen
@@ -35,10 +35,10 @@ Module mod_Status_HTML
 
 
             ' FSHost-Objekt aktualisieren
-            l_fsh_Scenery = FSHOST_GetObj()
+            l_fsh_Status = FSHOST_GetObj()
 
             ' Probe
-            If l_fsh_Scenery.ErrorText <> "" Then
+            If l_fsh_Status.ErrorText <> "" Then
                 ' Fehlermeldung holen
                 p_lblStatus.Text = "Error!"
 
@@ -47,10 +47,10 @@ Module mod_Status_HTML
                 If Not p_blnAutomat Then
                     ' The error text is encoded like all server text, so markup in it cannot change
                     ' the page.
-                    str_Img = "<html><body><small>" + Html_Encode(l_fsh_Scenery.ErrorText) + "</small></body></html"
+                    str_Html = "<html><body><small>" + Html_Encode(l_fsh_Status.ErrorText) + "</small></body></html"
 
                     p_htmStatus.Clear()
-                    p_htmStatus.Source = str_Img
+                    p_htmStatus.Source = str_Html
                 End If
 
                 l_blnRunning = False
@@ -59,70 +59,70 @@ Module mod_Status_HTML
 
 
             ' XML-Daten aufbereiten
-            l_fsh_Scenery.XML_Parse()
+            l_fsh_Status.XML_Parse()
 
 
             ' einen Eintrag je Spieler !!
-            str_Img = "<b>Server: " & Html_Encode(l_fsh_Scenery.FSH_ServerName) & "</b><br>"
+            str_Html = "<b>Server: " & Html_Encode(l_fsh_Status.FSH_ServerName) & "</b><br>"
 
-            str_Img = str_Img & "Pilots: " & CStr(l_fsh_Scenery.FSH_CurrentPilots) & "/" & Html_Encode(CStr(l_fsh_Scenery.FSH_MaxPilots))
-            If l_fsh_Scenery.FSH_CurrentObservers > 0 Then
-                str_Img = str_Img & ", Observer: " & CStr(l_fsh_Scenery.FSH_CurrentObservers) & "/" & Html_Encode(CStr(l_fsh_Scenery.FSH_MaxObservers))
+            str_Html = str_Html & "Pilots: " & l_fsh_Status.FSH_CurrentPilots & "/" & l_fsh_Status.FSH_MaxPilots
+            If l_fsh_Status.FSH_CurrentObservers > 0 Then
+                str_Html = str_Html & ", Observer: " & l_fsh_Status.FSH_CurrentObservers & "/" & l_fsh_Status.FSH_MaxObservers
             End If
-            str_Img = str_Img & "<br>"
+            str_Html = str_Html & "<br>"
 
-            If l_fsh_Scenery.FSH_Weather <> "" Then
-                str_Img = str_Img & "Weather: " & Html_Encode(l_fsh_Scenery.FSH_Weather) & vbNewLine
+            If l_fsh_Status.FSH_Weather <> "" Then
+                str_Html = str_Html & "Weather: " & Html_Encode(l_fsh_Status.FSH_Weather) & vbNewLine
             End If
 
             ' Blockumbruch
-            If (l_fsh_Scenery.FSH_CurrentObservers + _
-                l_fsh_Scenery.FSH_CurrentPilots) > 0 Then
-                str_Img = str_Img & " " & vbNewLine
+            If (l_fsh_Status.FSH_CurrentObservers + _
+                l_fsh_Status.FSH_CurrentPilots) > 0 Then
+                str_Html = str_Html & " " & vbNewLine
 
-                With l_fsh_Scenery
+                With l_fsh_Status
                     For idx_Player = 0 To UBound(.FSH_Players)
 
                         ' Kopfzeile
-                        str_Img = str_Img & "<b>" & Html_Encode(.FSH_Players(idx_Player).PlayerName) & "</b>: " & _
+                        str_Html = str_Html & "<b>" & Html_Encode(.FSH_Players(idx_Player).PlayerName) & "</b>: " & _
                             Html_Encode(.FSH_Players(idx_Player).NearAirport)
 
                         ' falls vorhanden: Distanz
                         If .FSH_Players(idx_Player).NearDistance <> "" Then
-                            str_Img = str_Img & " (" & Html_Encode(.FSH_Players(idx_Player).NearDistance) & ")"
+                            str_Html = str_Html & " (" & Html_Encode(.FSH_Players(idx_Player).NearDistance) & ")"
                         End If
-                        str_Img = str_Img & vbNewLine
+                        str_Html = str_Html & vbNewLine
 
                         ' Flugzeug
-                        str_Img = str_Img & Html_Encode(.FSH_Players(idx_Player).Aircraft)
-                        str_Img = str_Img & vbNewLine
+                        str_Html = str_Html & Html_Encode(.FSH_Players(idx_Player).Aircraft)
+                        str_Html = str_Html & vbNewLine
 
                         ' Geschwindigkeit 
-                        str_Img = str_Img & "GS: " & .FSH_Players(idx_Player).Speed & "kts, " & _
+                        str_Html = str_Html & "GS: " & .FSH_Players(idx_Player).Speed & "kts, " & _
                             "HDG: " & .FSH_Players(idx_Player).Heading & "°, " & _
                             "ALT: " & .FSH_Players(idx_Player).Altitude & "'"
-                        str_Img = str_Img & vbNewLine
+                        str_Html = str_Html & vbNewLine
 
                         ' Position
-                        str_Img = str_Img & "Lat: " & mod_MapMath.Format_LatLon(.FSH_Players(idx_Player).Latitude, "NS", 2) & _
+                        str_Html = str_Html & "Lat: " & mod_MapMath.Format_LatLon(.FSH_Players(idx_Player).Latitude, "NS", 2) & _
                             ", Lon: " & mod_MapMath.Format_LatLon(.FSH_Players(idx_Player).Longitude, "EW", 2)
-                        str_Img = str_Img & vbNewLine
+                        str_Html = str_Html & vbNewLine
 
                     Next
                 End With
             End If
 
-            str_Img = Replace(str_Img, vbNewLine, "<br>")
+            str_Html = Replace(str_Html, vbNewLine, "<br>")
 
             ' Label aktualisieren
-            str_Img = "<html><body><small>" + str_Img + "</small></body></html"
+            str_Html = "<html><body><small>" + str_Html + "</small></body></html"
 
             ' Anzeige aktualisieren
             ' HTMLTextbox aktualisieren
-            If str_Img <> p_htmStatus.Source Then
+            If str_Html <> p_htmStatus.Source Then
                 ' nur, wenn sich der Text geändert hat!
                 p_htmStatus.Clear()
-                p_htmStatus.Source = str_Img
+                p_htmStatus.Source = str_Html
             End If
 
             ' Statuszeile aktualisieren

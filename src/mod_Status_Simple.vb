@@ -156,7 +156,7 @@ Module mod_Status_Simple
     ''' Fetches the server status, then redraws in this order: background, grid, pilots. Every early
     ''' exit leaves the previous image in the PictureBox.
     ''' </summary>
-    Sub Status_Simple_Get(ByRef p_Bitmap As PictureBox, ByVal p_strPlayerName As String, ByVal p_dblZoom As Double)
+    Sub Status_Simple_Get(ByRef p_pbMap As PictureBox, ByVal p_strPlayerName As String, ByVal p_dblZoom As Double)
         ' Daten holen und Grafik zurück geben
         ' Aufruf erfolgt vom Timer=tmrStatus in Form=frmMain (Hauptformular!)
 
@@ -177,26 +177,26 @@ Module mod_Status_Simple
         Dim l_dblLongitude As Double
         Dim l_dblZoom As Double
 
-        Dim l_fsh_Scenery As New FSHost_XML
+        Dim l_fsh_Status As FSHost_XML
 
         Try
 
             ' FSHost-Objekt aktualisieren
-            l_fsh_Scenery = FSHOST_GetObj()
+            l_fsh_Status = FSHOST_GetObj()
 
 
             ' prüfen, ob Lesevorgang erfolgreich war
-            If l_fsh_Scenery.ErrorText <> "" Then
+            If l_fsh_Status.ErrorText <> "" Then
                 l_blnRunning = False
                 Exit Sub
             End If
 
 
             ' XML-Daten aufbereiten
-            l_fsh_Scenery.XML_Parse()
+            l_fsh_Status.XML_Parse()
 
             ' Grafik nur erzeugen, wenn Spieler vorhanden sind!
-            If (l_fsh_Scenery.FSH_CurrentObservers + l_fsh_Scenery.FSH_CurrentPilots) <= 0 Then
+            If (l_fsh_Status.FSH_CurrentObservers + l_fsh_Status.FSH_CurrentPilots) <= 0 Then
                 l_blnRunning = False
                 Exit Sub
 
@@ -204,7 +204,7 @@ Module mod_Status_Simple
 
 
             ' Größe der Picturebox ermitteln
-            With p_Bitmap
+            With p_pbMap
                 ' The size is read on every call, so the bitmap always matches the current size of the
                 ' PictureBox.
                 px_Size_Width = .Width
@@ -216,7 +216,7 @@ Module mod_Status_Simple
             l_gphStatus = Graphics.FromImage(l_bmpStatus)
 
             ' neue Koordinaten ermitteln
-            Player_Position_Get(l_fsh_Scenery, p_strPlayerName, l_dblLatitude, l_dblLongitude)
+            Player_Position_Get(l_fsh_Status, p_strPlayerName, l_dblLatitude, l_dblLongitude)
 
             ' Parameter
             l_dblZoom = p_dblZoom
@@ -241,15 +241,15 @@ Module mod_Status_Simple
             End If
 
             ' Spieler einzeichnen
-            Draw_Players(l_gphStatus, l_bmpStatus, l_fsh_Scenery)
+            Draw_Players(l_gphStatus, l_bmpStatus, l_fsh_Status)
             l_gphStatus.Dispose()
 
             ' Bitmap übernehmen, and release the one shown before
-            Dim l_imgOld As Image = p_Bitmap.Image
-            p_Bitmap.Image = l_bmpStatus
+            Dim l_imgOld As Image = p_pbMap.Image
+            p_pbMap.Image = l_bmpStatus
             If Not l_imgOld Is Nothing Then l_imgOld.Dispose()
 
-            p_Bitmap.Refresh()
+            p_pbMap.Refresh()
 
             l_blnRunning = False
         Finally
