@@ -311,7 +311,7 @@ Module modXCFStrings
         Dim dblBefore As Double
         Dim intAfter As Integer
         Dim strPluszahl As String
-        Dim strNullzahl As String
+        Dim strTausender As String
         Dim strPoint_iE As String
         Dim strPoint_L As String
         Dim dblWert As Double
@@ -320,7 +320,7 @@ Module modXCFStrings
         ' Formatting 1000 as "#,###.0" gives e.g. "1,000.0" or "1.000,0". Character 2 is then the
         ' locale's group sign and character 6 its decimal sign.
         strPluszahl = Format(1000.0#, "#,###.0")
-        strNullzahl = Mid(strPluszahl, 2, 1)
+        strTausender = Mid(strPluszahl, 2, 1)
         strPoint_iE = Mid(strPluszahl, 6, 1)
         If strPoint_iE = "." Then
             strPoint_L = ","
@@ -329,10 +329,10 @@ Module modXCFStrings
         End If
         ' Group signs are removed before the split, so a comma or point counts as decimal sign
         ' only when it is not the locale's group sign.
-        intPos_iE = InStr(strZahl, strNullzahl)
+        intPos_iE = InStr(strZahl, strTausender)
         Do While intPos_iE > 0
             strZahl = Left$(strZahl, intPos_iE - 1) & Mid(strZahl, intPos_iE + 1)
-            intPos_iE = InStr(strZahl, strNullzahl)
+            intPos_iE = InStr(strZahl, strTausender)
         Loop
         intPos_iE = InStr(strZahl, strPoint_iE)
         If intPos_iE > 0 Then

@@ -22,25 +22,25 @@ Module modXCFUtilities
     Private Declare Function OemToChar Lib "user32" Alias "OemToCharA" (ByVal lpszSrc As String, ByVal lpszDst As String) As Integer
     Private Declare Function CharToOem Lib "user32" Alias "CharToOemA" (ByVal lpszSrc As String, ByVal lpszDst As String) As Integer
 
-    Public Function SettingOn(ByVal p_blnEval As Boolean, ByVal p_strTrue As String, ByVal p_strFalse As String) As String
+    Public Function IIf(ByVal p_blnEval As Boolean, ByVal p_strTrue As String, ByVal p_strFalse As String) As String
         If p_blnEval Then
-            SettingOn = p_strTrue
+            IIf = p_strTrue
         Else
-            SettingOn = p_strFalse
+            IIf = p_strFalse
         End If
     End Function
-    Public Function SettingOn(ByVal p_blnEval As Boolean, ByVal p_dblTrue As Double, ByVal p_dblFalse As Double) As Double
+    Public Function IIf(ByVal p_blnEval As Boolean, ByVal p_dblTrue As Double, ByVal p_dblFalse As Double) As Double
         If p_blnEval Then
-            SettingOn = p_dblTrue
+            IIf = p_dblTrue
         Else
-            SettingOn = p_dblFalse
+            IIf = p_dblFalse
         End If
     End Function
-    Public Function SettingOn(ByVal p_blnEval As Boolean, ByVal p_intTrue As Integer, ByVal p_intFalse As Integer) As Integer
+    Public Function IIf(ByVal p_blnEval As Boolean, ByVal p_intTrue As Integer, ByVal p_intFalse As Integer) As Integer
         If p_blnEval Then
-            SettingOn = p_intTrue
+            IIf = p_intTrue
         Else
-            SettingOn = p_intFalse
+            IIf = p_intFalse
         End If
     End Function
     Public Function GetAppPath() As String
@@ -206,10 +206,10 @@ Module modXCFUtilities
         'History: 001  -  27.08.1999  - erstellt
         '-----------------------------------------------------------------------
         On Error Resume Next
-        Dim l_intUmgleitung As Integer
+        Dim l_intMaske As Integer
 
-        l_intUmgleitung = 1 << p_intBitNr
-        GetBit = p_lng And l_intUmgleitung
+        l_intMaske = 1 << p_intBitNr
+        GetBit = p_lng And l_intMaske
         ' Any set bit maps to 1, so the result is 0 or 1 whatever the bit position.
         If GetBit Then GetBit = 1 Else GetBit = 0
     End Function
@@ -223,19 +223,19 @@ Module modXCFUtilities
         'History: 001  -  27.08.1999 - erstellt
         '-----------------------------------------------------------------------
         On Error Resume Next
-        Dim l_intUmgleitung As Integer
+        Dim l_intMaske As Integer
 
-        l_intUmgleitung = 1 << p_intBitNr
+        l_intMaske = 1 << p_intBitNr
         ' Clearing subtracts the mask only when the bit is set, so clearing an already clear
         ' bit leaves the value as it is. Any p_intValue other than 0 sets the bit.
         If p_intValue = 0 Then
-            If p_lng And l_intUmgleitung Then
-                SetBit = p_lng - l_intUmgleitung
+            If p_lng And l_intMaske Then
+                SetBit = p_lng - l_intMaske
             Else
                 SetBit = p_lng
             End If
         Else
-            SetBit = p_lng Or l_intUmgleitung
+            SetBit = p_lng Or l_intMaske
         End If
 
     End Function

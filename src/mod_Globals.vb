@@ -50,7 +50,7 @@ Module mod_Globals
     Public Sub Settings_Save(ByRef p_frm As frmMain)
 
         g_objSettings.Item("servername") = p_frm.txtServer.Text
-        g_objSettings.Item("showbackgrounds") = SettingOn(p_frm.ckSetBack.Checked, "1", "0")
+        g_objSettings.Item("showbackgrounds") = IIf(p_frm.ckSetBack.Checked, "1", "0")
 
         ' The file is written after both values are stored, so one call persists both.
         g_objSettings.FileWrite()
