@@ -81,7 +81,7 @@ Module mod_Globals
 
     Public Sub Info_Show(ByRef p_frm As frmMain)
 
-        p_frm.lblProg.Text = "CE_FSHost_Watch v0.10 / 28.12.2004"
+        p_frm.lblProg.Text = "CE_FSHost_Watch v" & VERSION_NR & " / " & VERSION_DATE
         p_frm.lblCopy.Text = "© 2004 Max Muster, Switzerland" & vbNewLine & _
             "All rights reserved - no warranties."
         ' readme.txt is read from the application folder. If reading fails, the box gets Nothing

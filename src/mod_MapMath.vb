@@ -57,17 +57,8 @@ Module mod_MapMath
         On Error Resume Next
         Dim dist As Double 'in deg
         Const dbl_Radius As Double = 3443.9 'Erdradius
-        Dim dblAct1 As Double
-        Dim dblAct2 As Double
-        Dim dblAco1 As Double
-        Dim dblAco2 As Double
         Dim dblResult As Double
         Dim dblLonDif As Double
-
-        dblAct1 = p_dblLat1 * (PI / 180)
-        dblAct2 = p_dblLat2 * (PI / 180)
-        dblAco1 = p_dblLon1 * (PI / 180)
-        dblAco2 = p_dblLon2 * (PI / 180)
 
         dblLonDif = p_dblLon1 - p_dblLon2
 
@@ -190,7 +181,7 @@ Module mod_MapMath
         On Error Resume Next
         ' Retrieve arccos.
         If (Math.Abs(p_dblWert) <> 1) Then
-            acos = 1.5707963267948966 - Math.Atan(p_dblWert / Math.Sqrt(1 - (p_dblWert * p_dblWert)))
+            acos = PI / 2 - Math.Atan(p_dblWert / Math.Sqrt(1 - (p_dblWert * p_dblWert)))
 
         Else
             If p_dblWert = -1 Then

@@ -266,9 +266,6 @@ Module mod_Status_Simple
 
         Dim y_trans As Double
         Dim x_trans As Double
-        Dim blnDisplayLabel As Boolean
-
-        blnDisplayLabel = False
 
         Dim i As Integer
 
