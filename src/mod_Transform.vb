@@ -48,8 +48,8 @@ Module mod_Transform
             End If
         End If
 
-        p_dblX = m_dblX1 + (p_dblLongitude - m_dblLon1) * m_dblScaleL2Y
-        p_dblY = m_dblY1 + (p_dblLatitude - m_dblLat1) * m_dblScaleL2X
+        p_dblX = m_dblX1 + (p_dblLongitude - m_dblLon1) * m_dblScaleL2X
+        p_dblY = m_dblY1 + (p_dblLatitude - m_dblLat1) * m_dblScaleL2Y
         ' Latitude grows northwards while screen Y grows downwards, so Y is mirrored within the
         ' window, between Y1 and Y2.
         p_dblY = m_dblY1 + m_dblY2 - p_dblY
